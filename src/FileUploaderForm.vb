@@ -46,7 +46,8 @@ Public Class FileUploaderForm
         '--- Make an initial pass at all the files, reading from a command line file ---
 
         TotalBytes = 0
-        Dim strCommand As String = Microsoft.VisualBasic.Command()
+        ' A path with spaces comes quoted, and the quotes are no part of it.
+        Dim strCommand As String = Microsoft.VisualBasic.Command().Trim(""""c)
         If strCommand = "" Then
 
         Else
@@ -88,9 +89,15 @@ Public Class FileUploaderForm
         Dim item As ListViewItem
         Dim bytes As Long
 
-        ' The row is added before FileLen, so a missing file throws after its row already exists.
+        ' A file that can't be found is reported and left out of the list.
+        Try
+            bytes = FileLen(file)
+        Catch ex As Exception
+            MsgBox(ex.Message)
+            Exit Sub
+        End Try
         item = FileList.Items.Add(file)
-        bytes = FileLen(file)
+        item.Tag = bytes
         item.SubItems.Add(NiceBytes(bytes))
         item.SubItems.Add(Format(bytes / 1024 / 1024, "###.###"))
 
@@ -112,12 +119,12 @@ Public Class FileUploaderForm
         '--- Contact the server. It will spit out the dynamic URL that we should use
         '--- to form our upload request.
 
-        Dim request As Net.HttpWebRequest = Net.HttpWebRequest.Create(dstURL.Text)
         Dim response As Net.HttpWebResponse
         Try
+            Dim request As Net.HttpWebRequest = Net.HttpWebRequest.Create(dstURL.Text)
             response = request.GetResponse
-        Catch webex As Net.WebException
-            MsgBox(webex.Message)
+        Catch ex As Exception
+            MsgBox(ex.Message)
             Exit Sub
         End Try
 
@@ -158,10 +165,14 @@ Public Class FileUploaderForm
 
         End If
 
-        ' Checks the total of every listed file, checked or not. For example, 20,971,520 bytes is
-        ' 20 MB, which is over a 16 MB limit.
-        If TotalBytes / 1024 / 1024 > MaxMB Then
-            If MsgBox("The size of all your files exceeds the server's maximum upload file size of " & MaxMB & "MB" & vbCrLf & _
+        ' Each checked file is sent on its own, so the largest of them must fit. For example,
+        ' 20,971,520 bytes is 20 MB, which is over a 16 MB limit.
+        LargestFileSizeBytes = 0
+        For Each item As ListViewItem In FileList.CheckedItems
+            If item.Tag > LargestFileSizeBytes Then LargestFileSizeBytes = item.Tag
+        Next
+        If LargestFileSizeBytes / 1024 / 1024 > MaxMB Then
+            If MsgBox("The size of one of your files exceeds the server's maximum upload file size of " & MaxMB & "MB" & vbCrLf & _
                       "Upload failed. More information?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 OpenDocument("http://www.uploadguide.example/drupal/?q=uploadlimits")
             End If
@@ -199,8 +210,8 @@ Public Class FileUploaderForm
                 item.Selected = True
                 statusMain.Text = "Uploading " & File_Name(strFilePathName) & "..."
 
-                ' UploadFile blocks, so Cancel is only handled here between files. Abort is
-                ' checked after each file.
+                ' UploadFile blocks, so Cancel is only handled between files: a click during an
+                ' upload is taken after it, and Abort is checked after each file.
                 System.Windows.Forms.Application.DoEvents()
 
                 Try
@@ -216,6 +227,7 @@ Public Class FileUploaderForm
                     MsgBox(ex.Message)
 
                 End Try
+                System.Windows.Forms.Application.DoEvents()
 
                 item.Selected = False
             End If

@@ -51,11 +51,12 @@ Public Class UploaderTests
         IO.File.WriteAllBytes(MakeFile, data)
     End Function
 
-    ' Starts the program with a command file: the URL, a comment, a blank line and the files.
+    ' Starts the program with a command file, whose quoted path has a space: the URL, a comment,
+    ' a blank line and the files.
     Private Function StartProgram(ByVal url As String, ByVal ParamArray files() As String) As Process
-        Dim commandFile As String = IO.Path.Combine(Folder, "command.txt")
+        Dim commandFile As String = IO.Path.Combine(Folder, "command file.txt")
         IO.File.WriteAllLines(commandFile, {url, "; the files to send", ""}.Concat(files))
-        Return Start(Program, commandFile)
+        Return Start(Program, """" & commandFile & """")
     End Function
 
     Private Shared Function Xdotool(ByVal args As String) As String
@@ -92,8 +93,10 @@ Public Class UploaderTests
 
     <Fact>
     Public Sub StartsWithCommandFileAndStaysUp()
-        Dim uploader As Process = StartProgram("http://127.0.0.1/", MakeFile("a.txt", 10), MakeFile("b.txt", 20))
+        Dim uploader As Process = StartProgram("http://127.0.0.1/", MakeFile("a.txt", 10), IO.Path.Combine(Folder, "missing.txt"), MakeFile("b.txt", 20))
         Assert.NotEqual("", WindowOf(FormTitle))
+        ' The missing file is reported.
+        Assert.NotEqual("", WindowOf(MessageBoxTitle))
         Threading.Thread.Sleep(2000)
         Assert.False(uploader.HasExited)
     End Sub
@@ -116,8 +119,10 @@ Public Class UploaderTests
 
     <Fact>
     Public Sub UploadsTheCheckedFilesInOneSession()
-        Dim small As String = MakeFile("small.bin", 1000), large As String = MakeFile("large.bin", 160000)
-        Dim uploader As Process = StartProgram(StartServer(16), small, large, MakeFile("unchecked.bin", 3000))
+        ' Each file sent is under the limit of 1 MB though both are over it together, and the
+        ' unchecked file alone is over it.
+        Dim small As String = MakeFile("small.bin", 10000), large As String = MakeFile("large.bin", 1040000)
+        Dim uploader As Process = StartProgram(StartServer(1), small, large, MakeFile("unchecked.bin", 1100000))
         ' The third row's check box.
         Xdotool("mousemove --window " & WindowOf(FormTitle) & " 28 73 click 1")
         PressUploadFiles()
@@ -126,6 +131,34 @@ Public Class UploaderTests
         Assert.Equal({"large.bin", "small.bin"}, IO.Directory.GetFiles(session).Select(AddressOf IO.Path.GetFileName).OrderBy(Function(name) name))
         Assert.Equal(IO.File.ReadAllBytes(small), IO.File.ReadAllBytes(IO.Path.Combine(session, "small.bin")))
         Assert.Equal(IO.File.ReadAllBytes(large), IO.File.ReadAllBytes(IO.Path.Combine(session, "large.bin")))
+    End Sub
+
+    Private Shared Function NextRequest(ByVal server As Net.HttpListener) As Net.HttpListenerContext
+        Dim request As Threading.Tasks.Task(Of Net.HttpListenerContext) = server.GetContextAsync()
+        Assert.True(request.Wait(30000))
+        Return request.Result
+    End Function
+
+    <Fact>
+    Public Sub CancelDuringTheLastUploadKeepsTheProgramOpen()
+        ' A server of the test's own, which holds the upload until Cancel has been pressed.
+        Dim url As String = "http://127.0.0.1:" & FreePort() & "/"
+        Dim server As New Net.HttpListener
+        server.Prefixes.Add(url)
+        server.Start()
+        Dim uploader As Process = StartProgram(url, MakeFile("a.txt", 10))
+        PressUploadFiles()
+        Dim ask As Net.HttpListenerContext = NextRequest(server)
+        Dim answer() As Byte = System.Text.Encoding.ASCII.GetBytes("<strURL>" & url & "session</strURL>")
+        ask.Response.OutputStream.Write(answer, 0, answer.Length)
+        ask.Response.Close()
+        Dim upload As Net.HttpListenerContext = NextRequest(server)
+        ' Cancel stands where "Upload files" was.
+        PressUploadFiles()
+        upload.Response.Close()
+        Threading.Thread.Sleep(3000)
+        Assert.False(uploader.HasExited)
+        server.Stop()
     End Sub
 
     <Fact>
