@@ -34,7 +34,7 @@ Public Class FileUploaderForm
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FileUploaderForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Cancel sits exactly over the upload button, so only one of them is shown at a time.
         btnCancel.Visible = False
         statusMain.Text = "Gathering file information..."
