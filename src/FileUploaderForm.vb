@@ -25,7 +25,7 @@ Public Class FileUploaderForm
     Private Sub AddFiles(ByVal path As String, ByVal mask As String)
 
         Dim strFile As String
-        Dim strFiles(), strShortFiles() As String
+        Dim strFiles() As String
 
         strFiles = IO.Directory.GetFiles(path, mask)
         For Each strFile In strFiles
