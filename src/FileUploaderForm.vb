@@ -140,8 +140,7 @@ Public Class FileUploaderForm
                    Strings.Left(whole, 100), MsgBoxStyle.Exclamation)
             Exit Sub
         End If
-        ' InStr and Mid are 1-based, and 8 is the length of "<strURL>". If the tag starts at 5,
-        ' the value starts at 13 and runs pos2 - pos1 - 8 characters.
+        ' InStr and Mid are 1-based, and 8 is the length of "<strURL>".
         SessionID = Mid(whole, pos1 + 8, pos2 - pos1 - 8)
 
         '--- Now look for the max upload file size the server provides
@@ -165,8 +164,7 @@ Public Class FileUploaderForm
 
         End If
 
-        ' Each checked file is sent on its own, so the largest of them must fit. For example,
-        ' 20,971,520 bytes is 20 MB, which is over a 16 MB limit.
+        ' Each checked file is sent on its own, so the largest of them must fit.
         LargestFileSizeBytes = 0
         For Each item As ListViewItem In FileList.CheckedItems
             If item.Tag > LargestFileSizeBytes Then LargestFileSizeBytes = item.Tag
