@@ -102,7 +102,6 @@ Public Class FileUploaderForm
         item.SubItems.Add(Format(bytes / 1024 / 1024, "###.###"))
 
         TotalBytes = TotalBytes + bytes
-        If bytes > LargestFileSizeBytes Then LargestFileSizeBytes = bytes
 
         item.Checked = True
 
